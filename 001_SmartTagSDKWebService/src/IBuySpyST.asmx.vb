@@ -139,7 +139,7 @@ Public Class IBuySpyST
             ' the real target against the Images folder. For example, "CX-10" gives
             ' Images\CX-10.gif, while "..\web" resolves outside the folder and falls back to
             ' NoImage.gif.
-            Dim strImageFolder As String = System.IO.Path.GetFullPath(Server.MapPath(".\") & "Images\")
+            Dim strImageFolder As String = System.IO.Path.GetFullPath(Server.MapPath("./") & "Images/")
             Dim strImagePath As String = System.IO.Path.GetFullPath(strImageFolder _
                 & strProduct & ".gif")
 
@@ -151,7 +151,7 @@ Public Class IBuySpyST
                 strImagePath.StartsWith(strImageFolder, System.StringComparison.OrdinalIgnoreCase) Then
                 oImage = New Bitmap(strImagePath)
             Else
-                strImagePath = Server.MapPath(".\") & "Images\" _
+                strImagePath = Server.MapPath("./") & "Images/" _
                               & "NoImage.gif"
                 oImage = New Bitmap(strImagePath)
             End If
