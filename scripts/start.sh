@@ -6,8 +6,8 @@ set -euo pipefail
 top=$(cd "$(dirname "$0")/.." && pwd)
 run=/tmp/smarttag-run
 bash "$top/scripts/install.sh"
-dotnet build "$top/001_SmartTagSDKWebService/src/SmartTagSDKWebService.vbproj" -nologo -v q
-dotnet build "$top/stubs/SqlServerStandIn/SqlServerStandIn.vbproj" -nologo -v q -o "$run/standin"
+dotnet build "$top/001_SmartTagSDKWebService/src/SmartTagSDKWebService.vbproj" -nologo -v q -clp:ErrorsOnly
+dotnet build "$top/stubs/SqlServerStandIn/SqlServerStandIn.vbproj" -nologo -v q -clp:ErrorsOnly -o "$run/standin"
 mkdir -p "$run/tmp"
 pids=()
 stop() {

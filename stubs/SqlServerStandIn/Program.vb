@@ -180,65 +180,68 @@ Module Program
     ' COLMETADATA, a ROW per record, DONEINPROC.
     Sub WriteResult(reply As MemoryStream, reader As MySqlDataReader)
         Dim columns = reader.GetColumnSchema()
+        Dim types As Byte()() = columns.Select(AddressOf TypeInfo).ToArray()
         Dim rows As Long = 0
         WriteToken(reply, &H81, Sub(w)
                                     w.Write(CUShort(columns.Count))
-                                    For Each column In columns
+                                    For i As Integer = 0 To columns.Count - 1
                                         w.Write(0) ' user type
                                         w.Write(CUShort(1)) ' nullable
-                                        Select Case Type.GetTypeCode(column.DataType)
-                                            Case TypeCode.Int32, TypeCode.Int16, TypeCode.UInt16, TypeCode.SByte, TypeCode.Byte
-                                                w.Write(New Byte() {&H26, 4})
-                                            Case TypeCode.Int64, TypeCode.UInt32, TypeCode.UInt64
-                                                w.Write(New Byte() {&H26, 8})
-                                            Case TypeCode.Decimal
-                                                w.Write(New Byte() {&H6A, 17, CByte(Math.Min(38, column.NumericPrecision.Value)), CByte(column.NumericScale.Value)})
-                                            Case TypeCode.DateTime
-                                                w.Write(New Byte() {&H6F, 8})
-                                            Case TypeCode.Boolean
-                                                w.Write(New Byte() {&H68, 1})
-                                            Case Else
-                                                w.Write(CByte(&HE7))
-                                                w.Write(CUShort(8000))
-                                                w.Write(Collation)
-                                        End Select
-                                        WriteBVarChar(w, column.ColumnName)
+                                        w.Write(types(i))
+                                        WriteBVarChar(w, columns(i).ColumnName)
                                     Next
                                 End Sub)
         While reader.Read()
             rows += 1
             WriteToken(reply, &HD1, Sub(w)
                                         For i As Integer = 0 To columns.Count - 1
-                                            WriteValue(w, reader.GetValue(i), columns(i).NumericScale)
+                                            WriteValue(w, reader.GetValue(i), types(i))
                                         Next
                                     End Sub)
         End While
         reply.Write(Done(&HFF, &H11, rows))
     End Sub
 
-    Sub WriteValue(w As BinaryWriter, value As Object, scale As Integer?)
-        Select Case Type.GetTypeCode(value.GetType())
-            Case TypeCode.DBNull
-                ' every type but nvarchar marks NULL with a zero length
-                w.Write(CByte(0))
+    ' A column's TYPE_INFO: INTN, DECIMALN, DATETIMN, BITN, or NVARCHAR(4000) for all else.
+    Function TypeInfo(column As Common.DbColumn) As Byte()
+        Select Case Type.GetTypeCode(column.DataType)
             Case TypeCode.Int32, TypeCode.Int16, TypeCode.UInt16, TypeCode.SByte, TypeCode.Byte
-                w.Write(CByte(4))
-                w.Write(CInt(value))
+                Return {&H26, 4}
             Case TypeCode.Int64, TypeCode.UInt32, TypeCode.UInt64
-                w.Write(CByte(8))
-                w.Write(CLng(value))
+                Return {&H26, 8}
             Case TypeCode.Decimal
+                Return {&H6A, 17, CByte(Math.Min(38, column.NumericPrecision.Value)), CByte(column.NumericScale.Value)}
+            Case TypeCode.DateTime
+                Return {&H6F, 8}
+            Case TypeCode.Boolean
+                Return {&H68, 1}
+            Case Else
+                Return New Byte() {&HE7, &H40, &H1F}.Concat(Collation).ToArray()
+        End Select
+    End Function
+
+    Sub WriteValue(w As BinaryWriter, value As Object, info As Byte())
+        If value Is DBNull.Value Then
+            ' nvarchar marks NULL with the length FFFF, every other type with a zero length
+            If info(0) = &HE7 Then w.Write(UShort.MaxValue) Else w.Write(CByte(0))
+            Return
+        End If
+        Select Case info(0)
+            Case &H26
+                w.Write(info(1))
+                If info(1) = 4 Then w.Write(CInt(value)) Else w.Write(CLng(value))
+            Case &H6A
                 ' sign, then the value times ten to the scale as a 16-byte integer
-                Dim magnitude As Byte() = New BigInteger(Math.Abs(CDec(value)) * CDec(10 ^ scale.Value)).ToByteArray()
+                Dim magnitude As Byte() = New BigInteger(Math.Abs(CDec(value)) * CDec(10 ^ info(3))).ToByteArray()
                 w.Write(New Byte() {17, If(value < 0, 0, 1)})
                 w.Write(magnitude)
                 w.Write(New Byte(15 - magnitude.Length) {})
-            Case TypeCode.DateTime
+            Case &H6F
                 Dim time As DateTime = value
                 w.Write(CByte(8))
                 w.Write(CInt((time.Date - New DateTime(1900, 1, 1)).TotalDays))
                 w.Write(CUInt(time.TimeOfDay.TotalMilliseconds * 0.3))
-            Case TypeCode.Boolean
+            Case &H68
                 w.Write(New Byte() {1, If(value, 1, 0)})
             Case Else
                 Dim text As Byte() = Encoding.Unicode.GetBytes(value.ToString())
