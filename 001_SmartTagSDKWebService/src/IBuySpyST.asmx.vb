@@ -125,7 +125,7 @@ Public Class IBuySpyST
     End Function
 
     ''' <summary>
-    ''' Returns the product picture from Images\&lt;strProduct&gt;.gif as GIF bytes, or NoImage.gif
+    ''' Returns the product picture from Images/&lt;strProduct&gt;.gif as GIF bytes, or NoImage.gif
     ''' when that file is absent or lies outside the folder.
     ''' </summary>
     <WebMethod()> _
@@ -137,7 +137,7 @@ Public Class IBuySpyST
         Try
             ' GetFullPath resolves any ".." segments in strProduct, so the check below compares
             ' the real target against the Images folder. For example, "CX-10" gives
-            ' Images\CX-10.gif, while "..\web" resolves outside the folder and falls back to
+            ' Images/CX-10.gif, while "../web" resolves outside the folder and falls back to
             ' NoImage.gif.
             Dim strImageFolder As String = System.IO.Path.GetFullPath(Server.MapPath("./") & "Images/")
             Dim strImagePath As String = System.IO.Path.GetFullPath(strImageFolder _

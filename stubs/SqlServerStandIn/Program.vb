@@ -37,8 +37,6 @@ Module Program
                             Send(stream, LoginReply(database))
                         Case 1, 3 ' SQL batch, RPC
                             Send(stream, Execute(database, type = 3, request))
-                        Case 6 ' attention: the call is over already
-                            Send(stream, Done(&HFD, &H20, 0))
                     End Select
                 Loop
             Catch ex As IOException
@@ -130,7 +128,7 @@ Module Program
                     Loop While reader.NextResult()
                 End Using
                 If isRpc Then
-                    WriteToken(reply, &H79, Nothing) ' RETURNSTATUS 0
+                    reply.Write(New Byte() {&H79, 0, 0, 0, 0}) ' RETURNSTATUS 0
                     reply.Write(Done(&HFE, 0, 0))
                 Else
                     reply.Write(Done(&HFD, 0, 0))
@@ -250,13 +248,13 @@ Module Program
         End Select
     End Sub
 
-    ' A token with a two-byte length before its body.
+    ' A token; all but COLMETADATA and ROW carry a two-byte length before the body.
     Sub WriteToken(reply As MemoryStream, token As Byte, body As Action(Of BinaryWriter))
         Dim content As New MemoryStream()
         Dim w As New BinaryWriter(content)
-        If body Is Nothing Then w.Write(0) Else body(w)
+        body(w)
         reply.WriteByte(token)
-        If token <> &HD1 AndAlso token <> &H79 AndAlso token <> &H81 Then reply.Write(BitConverter.GetBytes(CUShort(content.Length)))
+        If token <> &HD1 AndAlso token <> &H81 Then reply.Write(BitConverter.GetBytes(CUShort(content.Length)))
         reply.Write(content.ToArray())
     End Sub
 
