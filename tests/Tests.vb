@@ -63,6 +63,13 @@ Public Class ServiceTests
         Assert.Equal(picture, ImageSize(service.GetImage("OUT-3")))
         Assert.Equal(noImage, ImageSize(service.GetImage("no-such-model")))
         Assert.Equal(noImage, ImageSize(service.GetImage("../Web.config")))
+        ' A picture that cannot be decoded gives Nothing, not a fault.
+        IO.File.WriteAllText(folder & "BROKEN-1.gif", "not a picture")
+        Try
+            Assert.Null(service.GetImage("BROKEN-1"))
+        Finally
+            IO.File.Delete(folder & "BROKEN-1.gif")
+        End Try
     End Sub
 
     <Fact>

@@ -160,13 +160,13 @@ Public Class IBuySpyST
             ' always receive GIF bytes.
             oImage.Save(oMem, ImageFormat.Gif)
 
-            Dim oBuff As Byte() = oMem.GetBuffer
+            Dim oBuff As Byte() = oMem.ToArray
 
             Return oBuff
         Catch ex As Exception
             Console.Write(ex.ToString)
         Finally
-            oImage.Dispose()
+            If Not oImage Is Nothing Then oImage.Dispose()
             oMem = Nothing
         End Try
 
@@ -186,8 +186,8 @@ Public Class IBuySpyST
 
         ' create the Connection & DataAdapter
         Dim myConnection As New SqlConnection
-        ' This method has no Try block, so a connection or procedure failure reaches the caller as
-        ' a SOAP fault instead of an empty result.
+        ' A connection or procedure failure is not caught here, so it reaches the caller as a SOAP
+        ' fault instead of an empty result.
         myConnection.ConnectionString = SQLConnectionString
         myConnection.Open()
 
@@ -208,7 +208,13 @@ Public Class IBuySpyST
         oParam.Value = endDate
 
         dadapter.SelectCommand = cmdGetPrice
-        dadapter.Fill(myDataSet, "Sales")
+        Try
+            dadapter.Fill(myDataSet, "Sales")
+        Catch
+            ' the open connection is closed before the failure goes on to the caller
+            myConnection.Close()
+            Throw
+        End Try
 
         ' populate DataSet from DataAdapter
         Dim strXML As String
@@ -299,7 +305,7 @@ Public Class IBuySpyST
             oParam = Nothing
             If Not myReader Is Nothing Then myReader.Close()
             myReader = Nothing
-            myCommand.Dispose()
+            If Not myCommand Is Nothing Then myCommand.Dispose()
             myConnection.Close()
             myConnection.Dispose()
         End Try
@@ -352,9 +358,9 @@ Public Class IBuySpyST
             Console.Write(e.ToString)
         Finally
             oParam = Nothing
-            myReader.Close()
+            If Not myReader Is Nothing Then myReader.Close()
             myReader = Nothing
-            myCommand.Dispose()
+            If Not myCommand Is Nothing Then myCommand.Dispose()
             myConnection.Close()
             myConnection.Dispose()
         End Try
@@ -407,9 +413,9 @@ Public Class IBuySpyST
             Console.Write(e.ToString)
         Finally
             oParam = Nothing
-            myReader.Close()
+            If Not myReader Is Nothing Then myReader.Close()
             myReader = Nothing
-            myCommand.Dispose()
+            If Not myCommand Is Nothing Then myCommand.Dispose()
             myConnection.Close()
             myConnection.Dispose()
 
@@ -463,9 +469,9 @@ Public Class IBuySpyST
             Console.Write(e.ToString)
         Finally
             oParam = Nothing
-            myReader.Close()
+            If Not myReader Is Nothing Then myReader.Close()
             myReader = Nothing
-            myCommand.Dispose()
+            If Not myCommand Is Nothing Then myCommand.Dispose()
             myConnection.Close()
             myConnection.Dispose()
         End Try
@@ -581,7 +587,7 @@ Public Class IBuySpyST
             ' The XML string already holds its own copy of the data, so disposing the DataSet here
             ' does not affect the returned value.
             myDataSet.Dispose()
-            adapter.Dispose()
+            If Not adapter Is Nothing Then adapter.Dispose()
             myConnection.Close()
             myConnection.Dispose()
 
@@ -637,7 +643,7 @@ Public Class IBuySpyST
             Console.Write(e.ToString)
         Finally
 
-            adapter.Dispose()
+            If Not adapter Is Nothing Then adapter.Dispose()
             myDataSet.Dispose()
             myConnection.Close()
             myConnection.Dispose()
