@@ -549,7 +549,7 @@ Public Class IBuySpyST
         Try
 
             ' open the connection
-            myConnection.ConnectionString = sqlConnectionString
+            myConnection.ConnectionString = SQLConnectionString
             myConnection.Open()
 
             ' create the command object
@@ -570,9 +570,7 @@ Public Class IBuySpyST
 
             adapter = New SqlDataAdapter
             adapter.SelectCommand = command
-            ' VB names are case-insensitive, so myDataset here and sqlConnectionString above refer
-            ' to myDataSet and SQLConnectionString.
-            adapter.Fill(myDataset, "Products")
+            adapter.Fill(myDataSet, "Products")
 
             oParam = Nothing
             command.Dispose()
@@ -605,7 +603,7 @@ Public Class IBuySpyST
 
         ' declare variables
         Dim myConnection As New SqlConnection
-        Dim myDataset As New DataSet
+        Dim myDataSet As New DataSet
         Dim command As SqlCommand
         Dim adapter As SqlDataAdapter
         Dim strXML As String
@@ -633,8 +631,8 @@ Public Class IBuySpyST
             ' and are still sent by Fill.
             oParam = Nothing
 
-            adapter.Fill(myDataset, "Products")
-            strXML = myDataset.GetXml
+            adapter.Fill(myDataSet, "Products")
+            strXML = myDataSet.GetXml
 
             command.Dispose()
             Return strXML
