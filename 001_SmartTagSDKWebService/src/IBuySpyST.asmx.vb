@@ -192,22 +192,22 @@ Public Class IBuySpyST
         myConnection.Open()
 
         Dim dadapter As New SqlDataAdapter
-        Dim cmdGetPrice As New SqlCommand("procOrderDataByProduct", myConnection)
-        cmdGetPrice.CommandType = CommandType.StoredProcedure
+        Dim cmdGetOrderData As New SqlCommand("procOrderDataByProduct", myConnection)
+        cmdGetOrderData.CommandType = CommandType.StoredProcedure
 
         Dim oParam As SqlParameter
         ' The parameter size is 10, so a longer model number is cut to 10 characters before it
         ' reaches the procedure.
-        oParam = cmdGetPrice.Parameters.Add("@Model", SqlDbType.VarChar, 10)
+        oParam = cmdGetOrderData.Parameters.Add("@Model", SqlDbType.VarChar, 10)
         oParam.Value = strProduct
 
-        oParam = cmdGetPrice.Parameters.Add("@startDate", SqlDbType.DateTime)
+        oParam = cmdGetOrderData.Parameters.Add("@startDate", SqlDbType.DateTime)
         oParam.Value = startDate
 
-        oParam = cmdGetPrice.Parameters.Add("@endDate", SqlDbType.DateTime)
+        oParam = cmdGetOrderData.Parameters.Add("@endDate", SqlDbType.DateTime)
         oParam.Value = endDate
 
-        dadapter.SelectCommand = cmdGetPrice
+        dadapter.SelectCommand = cmdGetOrderData
         Try
             dadapter.Fill(myDataSet, "Sales")
         Catch
@@ -225,7 +225,7 @@ Public Class IBuySpyST
 
         oParam = Nothing
 
-        cmdGetPrice.Dispose()
+        cmdGetOrderData.Dispose()
         dadapter.Dispose()
         myConnection.Close()
         myConnection.Dispose()
@@ -499,14 +499,14 @@ Public Class IBuySpyST
             myConnection.Open()
 
             Dim dadapter As New SqlDataAdapter
-            Dim cmdGetPrice As New SqlCommand("procProductInfo", myConnection)
-            cmdGetPrice.CommandType = CommandType.StoredProcedure
+            Dim cmdGetProductInfo As New SqlCommand("procProductInfo", myConnection)
+            cmdGetProductInfo.CommandType = CommandType.StoredProcedure
 
             Dim oParam As SqlParameter
-            oParam = cmdGetPrice.Parameters.Add("@Model", SqlDbType.VarChar, 10)
+            oParam = cmdGetProductInfo.Parameters.Add("@Model", SqlDbType.VarChar, 10)
             oParam.Value = strProduct
 
-            dadapter.SelectCommand = cmdGetPrice
+            dadapter.SelectCommand = cmdGetProductInfo
             dadapter.Fill(myDataSet, "Product")
 
             ' populate DataSet from DataAdapter
@@ -516,7 +516,7 @@ Public Class IBuySpyST
 
             oParam = Nothing
 
-            cmdGetPrice.Dispose()
+            cmdGetProductInfo.Dispose()
             dadapter.Dispose()
 
             ' finally, return the dataset as an XML string
