@@ -160,9 +160,7 @@ Public Class IBuySpyST
             ' always receive GIF bytes.
             oImage.Save(oMem, ImageFormat.Gif)
 
-            Dim oBuff As Byte() = oMem.ToArray
-
-            Return oBuff
+            Return oMem.ToArray
         Catch ex As Exception
             Console.Write(ex.ToString)
         Finally
@@ -242,11 +240,11 @@ Public Class IBuySpyST
     ' Arguments:    Product ID or Model Number, Boolean for determining which to use
     ' Returns:      Decimal
     <WebMethod()> _
-    Public Function GetPrice(ByVal strProductID As String, ByVal blnUseID As Boolean) As [Decimal]
+    Public Function GetPrice(ByVal strProductID As String, ByVal blnUseID As Boolean) As Decimal
 
         Dim myCommand As SqlCommand
         Dim myConnection As SqlConnection
-        Dim dSalePrice As [Decimal]
+        Dim dSalePrice As Decimal
         Dim myReader As SqlDataReader
         Dim oParam As SqlParameter
 
@@ -286,7 +284,7 @@ Public Class IBuySpyST
             myReader.Read()
             ' DirectCast needs UnitCost to arrive as a .NET Decimal, as money and decimal columns
             ' do; any other column type throws InvalidCastException.
-            dSalePrice = DirectCast(myReader("UnitCost"), [Decimal])
+            dSalePrice = DirectCast(myReader("UnitCost"), Decimal)
             ' clean up objects
             oParam = Nothing
 
@@ -666,9 +664,7 @@ Public Class IBuySpyST
             ' StreamReader defaults to UTF-8, which matches the encoding WriteXml uses for a
             ' stream.
             oSR = New System.IO.StreamReader(oStream)
-            Dim strXML As String = oSR.ReadToEnd.ToString
-
-            Return strXML
+            Return oSR.ReadToEnd
         Catch e As Exception
             Console.Write(e.ToString)
         Finally
@@ -692,9 +688,7 @@ Public Class IBuySpyST
             oStream.Flush()
             oStream.Position = 0
             oSR = New System.IO.StreamReader(oStream)
-            Dim strXML As String = oSR.ReadToEnd.ToString
-
-            Return strXML
+            Return oSR.ReadToEnd
         Catch e As Exception
             Console.Write(e.ToString)
         Finally
@@ -717,9 +711,7 @@ Public Class IBuySpyST
             oStream.Flush()
             oStream.Position = 0
             oSR = New System.IO.StreamReader(oStream)
-            Dim strXML As String = oSR.ReadToEnd.ToString
-
-            Return strXML
+            Return oSR.ReadToEnd
         Catch e As Exception
             Console.Write(e.ToString)
         Finally
@@ -743,9 +735,7 @@ Public Class IBuySpyST
             oStream.Flush()
             oStream.Position = 0
             oSR = New System.IO.StreamReader(oStream)
-            Dim strXML As String = oSR.ReadToEnd.ToString
-
-            Return strXML
+            Return oSR.ReadToEnd
         Catch e As Exception
             Console.Write(e.ToString)
         Finally
