@@ -80,7 +80,7 @@ Public Class ServiceTests
 
     <Fact>
     Sub GetOrderDataByProductFaultsWhenItsCallFails()
-        ' SQL Server's datetime cannot hold year 1; the method has no Try, so the caller gets a fault.
+        ' SQL Server's datetime cannot hold year 1; the method passes the error on, so the caller gets a fault.
         Assert.Throws(Of Web.Services.Protocols.SoapException)(Function() service.GetOrderDataByProduct("CAM-100", Date.MinValue, DaysAgo(3)))
     End Sub
 
