@@ -184,8 +184,8 @@ Public Class IBuySpyST
 
         ' create the Connection & DataAdapter
         Dim myConnection As New SqlConnection
-        ' A connection or procedure failure is not caught here, so it reaches the caller as a SOAP
-        ' fault instead of an empty result.
+        ' A connection or procedure failure is passed on, so it reaches the caller as a SOAP fault
+        ' instead of an empty result.
         myConnection.ConnectionString = SQLConnectionString
         myConnection.Open()
 
